@@ -186,7 +186,7 @@ Public Class clsSystem
     Public Function IncludeStr(ByVal Str1 As String, ByVal Str2 As String) As Boolean
         Dim Str As String
         For Each Str In Str2.Split(",")
-            If Str1.IndexOf(Str) > 0 Then Return True
+            If Str1.IndexOf(Str) >= 0 Then Return True
         Next
         Return False
     End Function
@@ -488,7 +488,7 @@ Public Class clsSystem
                 ' 1 return Nothing.
                 Return Str.Substring(0, Str.IndexOf(SubStr))
             Case 1
-                Return Str.Substring(Str.IndexOf(SubStr) + 1)
+                Return Str.Substring(Str.IndexOf(SubStr) + SubStr.Length)
         End Select
     End Function
     Public Function GetWinVersion() As String
