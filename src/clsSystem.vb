@@ -9,8 +9,7 @@ Public Class clsSystem
     ''' </summary>
     Public Function GetSysName() As String
         Dim IpHe As System.Net.IPHostEntry = System.Net.Dns.GetHostByName(System.Net.Dns.GetHostName())
-        ' On a machine that is not joined to a domain, this is the computer name.
-        GetSysName = System.Environment.UserDomainName
+        GetSysName = System.Environment.MachineName
     End Function
 
     ''' <summary>
@@ -54,8 +53,10 @@ Public Class clsSystem
             ' CreateSubKey creates every missing key along the path. A string KeyValue is stored
             ' as a REG_SZ value.
             mSubReg = mReg.CreateSubKey(SubKey)
+            mSubReg.Close()
             mSubReg = mReg.OpenSubKey(SubKey, True)
             mSubReg.SetValue(KeyName, KeyValue)
+            mSubReg.Close()
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
@@ -94,6 +95,7 @@ Public Class clsSystem
             ' ErrMsg set means a missing key. A missing value returns "" with ErrMsg still empty.
             mSubReg = mReg.OpenSubKey(SubKey, False)
             ReadKey = mSubReg.GetValue(KeyName, ReadKey)
+            mSubReg.Close()
 
             ReadReg = ReadKey
         Catch ex As Exception
@@ -138,6 +140,7 @@ Public Class clsSystem
                 Case RegXiangMu.SubKeyTree
                     mSubReg.DeleteSubKeyTree(KeyName)
             End Select
+            mSubReg.Close()
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
@@ -211,11 +214,12 @@ Public Class clsSystem
         ErrMsg = ""
         Try
             If BackFile <> "" Then
-                Shell("regedit /e " & BackFile, AppWinStyle.MinimizedFocus, False)
+                ' Waits for the backup to finish, so it holds the registry from before the import.
+                Shell("regedit /e """ & BackFile & """", AppWinStyle.MinimizedFocus, True)
             End If
             ' Shell with Wait=False returns once regedit starts, so True means only that it was
             ' launched, not that the import succeeded.
-            Shell("regedit " & RegFile, AppWinStyle.MinimizedFocus, False)
+            Shell("regedit """ & RegFile & """", AppWinStyle.MinimizedFocus, False)
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
@@ -282,7 +286,7 @@ Public Class clsSystem
         Try
             ' /s suppresses regsvr32's message boxes. True means only that the process was
             ' launched.
-            Shell("regsvr32 /s " & DllFile, AppWinStyle.MinimizedFocus, False)
+            Shell("regsvr32 /s """ & DllFile & """", AppWinStyle.MinimizedFocus, False)
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
@@ -301,7 +305,7 @@ Public Class clsSystem
         ' Unregistering returns at once, and SavePath and BackPath are ignored.
         If FanZHuCe = True Then
             Try
-                Shell("regsvr32 /u " & DllFile, AppWinStyle.MinimizedFocus, False)
+                Shell("regsvr32 /u """ & DllFile & """", AppWinStyle.MinimizedFocus, False)
                 Return True
             Catch ex As Exception
                 ErrMsg = ex.Message
@@ -351,7 +355,7 @@ Public Class clsSystem
         End If
 
         Try
-            Shell("regsvr32 /s " & RegFile, AppWinStyle.MinimizedFocus, False)
+            Shell("regsvr32 /s """ & RegFile & """", AppWinStyle.MinimizedFocus, False)
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
@@ -780,7 +784,7 @@ Public Class clsSystem
             ' by position. The index is (row - 56) * 94 + column and starts at 1, as Mid requires.
             ' For example, 5601 gives 1, 5701 gives 95 and 8794 gives 31 * 94 + 94 = 3008. The
             ' table must stay at least that long and keep its order.
-            GetX = Mid(Ascii_Table, CInt((CDbl(Left(CStr(GBCode), 2)) - 56) * 94 + CDbl(Right(CStr(GBCode), 2))), 1)
+            GetX = UCase(Mid(Ascii_Table, CInt((CDbl(Left(CStr(GBCode), 2)) - 56) * 94 + CDbl(Right(CStr(GBCode), 2))), 1))
 
         End If
 

@@ -70,16 +70,19 @@ Public Class clsSystemTests
 
     <Fact>
     Public Sub RegeditFileImportsAndBacksUp()
-        IO.File.WriteAllLines(Work & "import.reg", {"Windows Registry Editor Version 5.00", "",
+        Dim Folder As String = Work & "Program Files\"
+        IO.Directory.CreateDirectory(Folder)
+        IO.File.WriteAllLines(Folder & "import.reg", {"Windows Registry Editor Version 5.00", "",
             "[HKEY_CURRENT_USER\" & TestKey & "\Imported]", """路径""=""C:\\Program Files\\UF""", """名称""=""用友"""})
-        Assert.True(Sys.RegeditFile(Work & "import.reg", Work & "backup.reg"), Sys.ErrMsg)
+        Sys.WriteReg(RegMainKey.CurrentUser, TestKey & "\Imported", "名称", "旧值")
+        Assert.True(Sys.RegeditFile(Folder & "import.reg", Folder & "backup.reg"), Sys.ErrMsg)
+        Assert.Contains("""名称""=""旧值""", IO.File.ReadAllText(Folder & "backup.reg"))
         Dim Deadline As Date = Now.AddSeconds(15)
-        While Sys.ReadReg(RegMainKey.CurrentUser, TestKey & "\Imported", "名称") = "" And Now < Deadline
+        While Sys.ReadReg(RegMainKey.CurrentUser, TestKey & "\Imported", "名称") = "旧值" And Now < Deadline
             Threading.Thread.Sleep(200)
         End While
         Assert.Equal("用友", Sys.ReadReg(RegMainKey.CurrentUser, TestKey & "\Imported", "名称"))
         Assert.Equal("C:\Program Files\UF", Sys.ReadReg(RegMainKey.CurrentUser, TestKey & "\Imported", "路径"))
-        Assert.True(Sys.isFileExist(Work & "backup.reg"))
     End Sub
 
     <Fact>
@@ -262,6 +265,6 @@ Public Class clsSystemTests
     <Fact>
     Public Sub MyIndexGivesPinyinInitials()
         Assert.Equal("ZHRMGHG", Sys.MyIndex("中华人民共和国"))
-        Assert.Equal("c1a", Sys.MyIndex("亍1a"))
+        Assert.Equal("C1a", Sys.MyIndex("亍1a"))
     End Sub
 End Class
