@@ -8,7 +8,6 @@ Public Class clsSystem
     ''' 获取本机名
     ''' </summary>
     Public Function GetSysName() As String
-        Dim IpHe As System.Net.IPHostEntry = System.Net.Dns.GetHostByName(System.Net.Dns.GetHostName())
         GetSysName = System.Environment.MachineName
     End Function
 
@@ -460,7 +459,6 @@ Public Class clsSystem
         ' FileMode.Create above truncates any existing file.
         strWriter = New System.IO.StreamWriter(FileStre, System.Text.Encoding.Default)
         Try
-            Dim al As Integer = TxtString.GetUpperBound(0)
             Dim iRow As String
             For Each iRow In TxtString
                 ' Every element, including the last, is followed by a line break.
