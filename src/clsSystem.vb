@@ -447,30 +447,30 @@ Public Class clsSystem
     ''' <returns>Boolean</returns>
     Public Function WriteTxtFile(ByVal TxtFile As String, ByVal TxtString As String()) As Boolean
         ErrMsg = ""
-        Dim FileStre As System.IO.FileStream
-        Dim strWriter As System.IO.StreamWriter
+        Dim sStream As System.IO.FileStream
+        Dim sWriter As System.IO.StreamWriter
         Try
-            FileStre = New System.IO.FileStream(TxtFile, IO.FileMode.Create)
+            sStream = New System.IO.FileStream(TxtFile, IO.FileMode.Create)
         Catch ex As Exception
             ErrMsg = ex.Message
             Return False
         End Try
         ' Writes with the ANSI code page so ReadTxtFile reads it back the same way.
         ' FileMode.Create above truncates any existing file.
-        strWriter = New System.IO.StreamWriter(FileStre, System.Text.Encoding.Default)
+        sWriter = New System.IO.StreamWriter(sStream, System.Text.Encoding.Default)
         Try
-            Dim iRow As String
-            For Each iRow In TxtString
+            Dim EveryRow As String
+            For Each EveryRow In TxtString
                 ' Every element, including the last, is followed by a line break.
-                strWriter.WriteLine(iRow)
+                sWriter.WriteLine(EveryRow)
             Next
-            strWriter.Close()
-            FileStre.Close()
+            sWriter.Close()
+            sStream.Close()
             Return True
         Catch ex As Exception
             ErrMsg = ex.Message
-            strWriter.Close()
-            FileStre.Close()
+            sWriter.Close()
+            sStream.Close()
             Return False
         End Try
 
@@ -574,17 +574,17 @@ Public Class clsSystem
             ErrMsg = ex.Message
             Return False
         End Try
-        Dim DlSt As DataRow()
+        Dim FoundRows As DataRow()
 
         ' Where uses DataTable.Select filter syntax. Only the first matching row is acted on.
-        DlSt = XMLDs.Tables(0).Select(Where)
-        If DlSt.GetUpperBound(0) = -1 Then
+        FoundRows = XMLDs.Tables(0).Select(Where)
+        If FoundRows.GetUpperBound(0) = -1 Then
             ErrMsg = "没有找到需要删除的值。"
             Return False
         End If
 
         ' Remove takes the row out immediately, so WriteXml no longer writes it.
-        XMLDs.Tables(0).Rows.Remove(DlSt(0))
+        XMLDs.Tables(0).Rows.Remove(FoundRows(0))
         Try
             XMLDs.WriteXml(XMLFile)
             Return True
@@ -606,7 +606,7 @@ Public Class clsSystem
             ErrMsg = "文件[ " & XMLFile & " ]不存在"
             Return False
         End If
-        Dim UPars As DataRow()
+        Dim FoundRows As DataRow()
         Dim i As Integer
         Dim XMLDs As New DataSet
         Try
@@ -615,15 +615,15 @@ Public Class clsSystem
             ErrMsg = ex.Message
             Return False
         End Try
-        UPars = XMLDs.Tables(0).Select(Where)
-        If UPars.GetUpperBound(0) = -1 Then
+        FoundRows = XMLDs.Tables(0).Select(Where)
+        If FoundRows.GetUpperBound(0) = -1 Then
             ErrMsg = "没有得到任何值"
             Return False
         End If
 
         For i = 0 To Values.GetUpperBound(0)
             ' Values(i) goes to column i. Columns past the end of Values keep their old contents.
-            UPars(0)(i) = Values(i)
+            FoundRows(0)(i) = Values(i)
         Next
 
         Try
@@ -678,15 +678,15 @@ Public Class clsSystem
             ErrMsg = ex.Message
             Return False
         End Try
-        Dim DRW As DataRow()
+        Dim FoundRows As DataRow()
 
-        DRW = XMLDs.Tables(0).Select(Where)
-        If DRW.GetUpperBound(0) = -1 Then
+        FoundRows = XMLDs.Tables(0).Select(Where)
+        If FoundRows.GetUpperBound(0) = -1 Then
             ErrMsg = "没有得到任何值"
             Return False
         End If
         ' Value is left untouched on any failure. A DBNull cell comes back as "".
-        Value = DRW(0)(ColName).ToString
+        Value = FoundRows(0)(ColName).ToString
         Return True
     End Function
 
@@ -722,13 +722,13 @@ Public Class clsSystem
     ''' </summary>
     Private Function GetOneIndex(ByVal OneIndexTxt As String) As String
 
-        Dim strAscASC As Integer
+        Dim AscCode As Integer
 
-        strAscASC = Asc(OneIndexTxt)
+        AscCode = Asc(OneIndexTxt)
 
         ' Values 0 to 255 are single-byte characters, so ASCII letters, digits and punctuation are
         ' returned unchanged and not indexed.
-        If strAscASC >= 0 And strAscASC < 256 Then
+        If AscCode >= 0 And AscCode < 256 Then
 
             GetOneIndex = OneIndexTxt
 
@@ -739,50 +739,50 @@ Public Class clsSystem
             ' becomes the row and the trail byte minus 160 becomes the column, each padded to two
             ' digits and joined. For example, lead byte 176 and trail byte 161 give "16" & "01",
             ' which is 1601.
-            GetOneIndex = GetX(CInt(Format((strAscASC + 65536) \ 256 - 160, "00") & Format(Math.Abs((strAscASC + 65536) Mod 256 - 160), "00")))
+            GetOneIndex = GetGBCodeIndex(CInt(Format((AscCode + 65536) \ 256 - 160, "00") & Format(Math.Abs((AscCode + 65536) Mod 256 - 160), "00")))
 
         End If
 
     End Function
 
-    Private Function GetX(ByVal GBCode As Integer) As String
+    Private Function GetGBCodeIndex(ByVal GBCode As Integer) As String
 
         ' Each range includes its lower bound and excludes its upper bound, except Z, which
         ' includes 5589. The ranges do not overlap, so their order does not matter. A code outside
-        ' every range, such as 5590 to 5600, leaves GetX as Nothing, so that character adds
-        ' nothing to the index. No range yields I, U or V.
-        If GBCode >= 1601 And GBCode < 1637 Then GetX = "A"
-        If GBCode >= 1637 And GBCode < 1833 Then GetX = "B"
-        If GBCode >= 1833 And GBCode < 2078 Then GetX = "C"
-        If GBCode >= 2078 And GBCode < 2274 Then GetX = "D"
-        If GBCode >= 2274 And GBCode < 2302 Then GetX = "E"
-        If GBCode >= 2302 And GBCode < 2433 Then GetX = "F"
-        If GBCode >= 2433 And GBCode < 2594 Then GetX = "G"
-        If GBCode >= 2594 And GBCode < 2787 Then GetX = "H"
-        If GBCode >= 2787 And GBCode < 3106 Then GetX = "J"
-        If GBCode >= 3106 And GBCode < 3212 Then GetX = "K"
-        If GBCode >= 3212 And GBCode < 3472 Then GetX = "L"
-        If GBCode >= 3472 And GBCode < 3635 Then GetX = "M"
-        If GBCode >= 3635 And GBCode < 3722 Then GetX = "N"
-        If GBCode >= 3722 And GBCode < 3730 Then GetX = "O"
-        If GBCode >= 3730 And GBCode < 3858 Then GetX = "P"
-        If GBCode >= 3858 And GBCode < 4027 Then GetX = "Q"
-        If GBCode >= 4027 And GBCode < 4086 Then GetX = "R"
-        If GBCode >= 4086 And GBCode < 4390 Then GetX = "S"
-        If GBCode >= 4390 And GBCode < 4558 Then GetX = "T"
-        If GBCode >= 4558 And GBCode < 4684 Then GetX = "W"
-        If GBCode >= 4684 And GBCode < 4925 Then GetX = "X"
-        If GBCode >= 4925 And GBCode < 5249 Then GetX = "Y"
-        If GBCode >= 5249 And GBCode <= 5589 Then GetX = "Z"
+        ' every range, such as 5590 to 5600, leaves GetGBCodeIndex as Nothing, so that character
+        ' adds nothing to the index. No range yields I, U or V.
+        If GBCode >= 1601 And GBCode < 1637 Then GetGBCodeIndex = "A"
+        If GBCode >= 1637 And GBCode < 1833 Then GetGBCodeIndex = "B"
+        If GBCode >= 1833 And GBCode < 2078 Then GetGBCodeIndex = "C"
+        If GBCode >= 2078 And GBCode < 2274 Then GetGBCodeIndex = "D"
+        If GBCode >= 2274 And GBCode < 2302 Then GetGBCodeIndex = "E"
+        If GBCode >= 2302 And GBCode < 2433 Then GetGBCodeIndex = "F"
+        If GBCode >= 2433 And GBCode < 2594 Then GetGBCodeIndex = "G"
+        If GBCode >= 2594 And GBCode < 2787 Then GetGBCodeIndex = "H"
+        If GBCode >= 2787 And GBCode < 3106 Then GetGBCodeIndex = "J"
+        If GBCode >= 3106 And GBCode < 3212 Then GetGBCodeIndex = "K"
+        If GBCode >= 3212 And GBCode < 3472 Then GetGBCodeIndex = "L"
+        If GBCode >= 3472 And GBCode < 3635 Then GetGBCodeIndex = "M"
+        If GBCode >= 3635 And GBCode < 3722 Then GetGBCodeIndex = "N"
+        If GBCode >= 3722 And GBCode < 3730 Then GetGBCodeIndex = "O"
+        If GBCode >= 3730 And GBCode < 3858 Then GetGBCodeIndex = "P"
+        If GBCode >= 3858 And GBCode < 4027 Then GetGBCodeIndex = "Q"
+        If GBCode >= 4027 And GBCode < 4086 Then GetGBCodeIndex = "R"
+        If GBCode >= 4086 And GBCode < 4390 Then GetGBCodeIndex = "S"
+        If GBCode >= 4390 And GBCode < 4558 Then GetGBCodeIndex = "T"
+        If GBCode >= 4558 And GBCode < 4684 Then GetGBCodeIndex = "W"
+        If GBCode >= 4684 And GBCode < 4925 Then GetGBCodeIndex = "X"
+        If GBCode >= 4925 And GBCode < 5249 Then GetGBCodeIndex = "Y"
+        If GBCode >= 5249 And GBCode <= 5589 Then GetGBCodeIndex = "Z"
         If GBCode >= 5601 And GBCode <= 8794 Then
 
-            Const Ascii_Table As String = "cjwgnspgcenegypbtwxzdxykygtpjnmjqmbsgzscyjsyyfpggbzgydywjkgaljswkbjqhyjwpdzlsgmrybywwccgznkydgttngjeyekzydcjnmcylqlypyqbqrpzslwbdgkjfyxjwcltbncxjjjjcxdtqsqzycdxxhgckbphffsspybgmxjbbyglbhlssmzmpjhsojnghdzcdklgjhsgqzhxqgkezzwymcscjnyetxadzpmdssmzjjqjyzcjjfwqjbdzbjgdnzcbwhgxhqkmwfbpbqdtjjzkqhylcgxfptyjyyzpsjlfchmqshgmmxsxjpkdcmbbqbefsjwhwwgckpylqbgldlcctnmaeddksjngkcsgxlhzaybdbtsdkdylhgymylcxpycjndqjwxqxfyyfjlejbzrwccqhqcsbzkymgplbmcrqcflnymyqmsqtrbcjthztqfrxchxmcjcjlxqgjmshzkbswxemdlckfsydsglycjjssjnqbjctyhbftdcyjdgwyghqfrxwckqkxebpdjpxjqsrmebwgjlbjslyysmdxlclqkxlhtjrjjmbjhxhwywcbhtrxxglhjhfbmgykldyxzpplggpmtcbbajjzyljtyanjgbjflqgdzyqcaxbkclecjsznslyzhlxlzcghbxzhznytdsbcjkdlzayffydlabbgqszkggldndnyskjshdlxxbcghxyggdjmmzngmmccgwzszxsjbznmlzdthcqydbdllscddnlkjyhjsycjlkohqasdhnhcsgaehdaashtcplcpqybsdmpjlpcjaqlcdhjjasprchngjnlhlyyqyhwzpnccgwwmzffjqqqqxxaclbhkdjxdgmmydjxzllsygxgkjrywzwyclzmcsjzldbndcfcxyhlschycjqppqagmnyxpfrkssbjlyxyjjglnscmhcwwmnzjjlhmhchsyppttxrycsxbyhcsmxjsxnbwgpxxtaybgajcxlypdccwqocwkccsbnhcpdyznbcyytyckskybsqkkytqqxfcwchcwkelcqbsqyjqcclmthsywhmktlkjlychwheqjhtjhppqpqscfymmcmgbmhglgsllysdllljpchmjhwljcyhzjxhdxjlhxrswlwzjcbxmhzqxsdzpmgfcsglsdymjshxpjxomyqknmyblrthbcftpmgyxlchlhlzylxgsssscclsldclepbhshxyyfhbmgdfycnjqwlqhjjcywjztejjdhfblqxtqkwhdchqxagtlxljxmsljhdzkzjecxjcjnmbbjcsfywkbjzghysdcpqyrsljpclpwxsdwejbjcbcnaytmgmbapclyqbclzxcbnmsggfnzjjbzsfqyndxhpcqkzczwalsbccjxpozgwkybsgxfcfcdkhjbstlqfsgdslqwzkxtmhsbgzhjcrglyjbpmljsxlcjqqhzmjczydjwbmjklddpmjegxyhylxhlqyqhkycwcjmyhxnatjhyccxzpcqlbzwwwtwbqcmlbmynjcccxbbsnzzljpljxyztzlgcldcklyrzzgqtgjhhgjljaxfgfjzslcfdqzlclgjdjcsnclljpjqdcclcjxmyzftsxgcgsbrzxjqqcczhgyjdjqqlzxjyldlbcyamcstylbdjbyregklzdzhldszchznwczcllwjqjjjkdgjcolbbzppglghtgzcygezmycnqcycyhbhgxkamtxyxnbskyzzgjzlqjdfcjxdygjqjjpmgwgjjjpkjsbgbmmcjssclpqpdxcdyykypcjddyygywchjrtgcnyqldkljczzgzccjgdyksgpzmdlcphnjafyzdjcnmwescsglbtzcgmsdllyxqsxsbljsbbsgghfjlwpmzjnlyywdqshzxtyywhmcyhywdbxbtlmswyyfsbjcbdxxlhjhfpsxzqhfzmqcztqcxzxrdkdjhnnyzqqfnqdmmgnydxmjgdhcdycbffallztdltfkmxqzdngeqdbdczjdxbzgsqqddjcmbkxffxmkdmcsychzcmljdjynhprsjmkmpcklgdbqtfzswtfgglyplljzhgjjgypzltcsmcnbtjbhfkdhbyzgkpbbymtdlsxsbnpdkleycjnycdykzddhqgsdzsctarlltkzlgecllkjljjaqnbdggghfjtzqjsecshalqfmmgjnlyjbbtmlycxdcjpldlpcqdhsycbzsckbzmsljflhrbjsnbrgjhxpdgdjybzgdlgcsezgxlblgyxtwmabchecmwyjyzlljjshlgndjlslygkdzpzxjyyzlpcxszfgwyydlyhcljscmbjhblyjlycblydpdqysxktbytdkdxjypcnrjmfdjgklccjbctbjddbblblcdqrppxjcglzcshltoljnmdddlngkaqakgjgyhheznmshrphqqjchgmfprxcjgdychghlyrzqlcngjnzsqdkqjymszswlcfqjqxgbggxmdjwlmcrnfkkfsyyljbmqammmycctbshcptxxzzsmphfshmclmldjfyqxsdyjdjjzzhqpdszglssjbckbxyqzjsgpsxjzqznqtbdkwxjkhhgflbcsmdldgdzdblzkycqnncsybzbfglzzxswmsccmqnjqsbdqsjtxxmbldxcclzshzcxrqjgjylxzfjphymzqqydfqjjlcznzjcdgzygcdxmzysctlkphtxhtlbjxjlxscdqccbbqjfqzfsltjbtkqbsxjjljchczdbzjdczjccprnlqcgpfczlclcxzdmxmphgsgzgszzqjxlwtjpfsyaslcjbtckwcwmytcsjjljcqlwzmalbxyfbpnlschtgjwejjxxglljstgshjqlzfkcgnndszfdeqfhbsaqdgylbxmmygszldydjmjjrgbjgkgdhgkblgkbdmbylxwcxyttybkmrjjzxqjbhlmhmjjzmqasldcyxyqdlqcafywyxqhz"
+            Const PinYin_Table As String = "cjwgnspgcenegypbtwxzdxykygtpjnmjqmbsgzscyjsyyfpggbzgydywjkgaljswkbjqhyjwpdzlsgmrybywwccgznkydgttngjeyekzydcjnmcylqlypyqbqrpzslwbdgkjfyxjwcltbncxjjjjcxdtqsqzycdxxhgckbphffsspybgmxjbbyglbhlssmzmpjhsojnghdzcdklgjhsgqzhxqgkezzwymcscjnyetxadzpmdssmzjjqjyzcjjfwqjbdzbjgdnzcbwhgxhqkmwfbpbqdtjjzkqhylcgxfptyjyyzpsjlfchmqshgmmxsxjpkdcmbbqbefsjwhwwgckpylqbgldlcctnmaeddksjngkcsgxlhzaybdbtsdkdylhgymylcxpycjndqjwxqxfyyfjlejbzrwccqhqcsbzkymgplbmcrqcflnymyqmsqtrbcjthztqfrxchxmcjcjlxqgjmshzkbswxemdlckfsydsglycjjssjnqbjctyhbftdcyjdgwyghqfrxwckqkxebpdjpxjqsrmebwgjlbjslyysmdxlclqkxlhtjrjjmbjhxhwywcbhtrxxglhjhfbmgykldyxzpplggpmtcbbajjzyljtyanjgbjflqgdzyqcaxbkclecjsznslyzhlxlzcghbxzhznytdsbcjkdlzayffydlabbgqszkggldndnyskjshdlxxbcghxyggdjmmzngmmccgwzszxsjbznmlzdthcqydbdllscddnlkjyhjsycjlkohqasdhnhcsgaehdaashtcplcpqybsdmpjlpcjaqlcdhjjasprchngjnlhlyyqyhwzpnccgwwmzffjqqqqxxaclbhkdjxdgmmydjxzllsygxgkjrywzwyclzmcsjzldbndcfcxyhlschycjqppqagmnyxpfrkssbjlyxyjjglnscmhcwwmnzjjlhmhchsyppttxrycsxbyhcsmxjsxnbwgpxxtaybgajcxlypdccwqocwkccsbnhcpdyznbcyytyckskybsqkkytqqxfcwchcwkelcqbsqyjqcclmthsywhmktlkjlychwheqjhtjhppqpqscfymmcmgbmhglgsllysdllljpchmjhwljcyhzjxhdxjlhxrswlwzjcbxmhzqxsdzpmgfcsglsdymjshxpjxomyqknmyblrthbcftpmgyxlchlhlzylxgsssscclsldclepbhshxyyfhbmgdfycnjqwlqhjjcywjztejjdhfblqxtqkwhdchqxagtlxljxmsljhdzkzjecxjcjnmbbjcsfywkbjzghysdcpqyrsljpclpwxsdwejbjcbcnaytmgmbapclyqbclzxcbnmsggfnzjjbzsfqyndxhpcqkzczwalsbccjxpozgwkybsgxfcfcdkhjbstlqfsgdslqwzkxtmhsbgzhjcrglyjbpmljsxlcjqqhzmjczydjwbmjklddpmjegxyhylxhlqyqhkycwcjmyhxnatjhyccxzpcqlbzwwwtwbqcmlbmynjcccxbbsnzzljpljxyztzlgcldcklyrzzgqtgjhhgjljaxfgfjzslcfdqzlclgjdjcsnclljpjqdcclcjxmyzftsxgcgsbrzxjqqcczhgyjdjqqlzxjyldlbcyamcstylbdjbyregklzdzhldszchznwczcllwjqjjjkdgjcolbbzppglghtgzcygezmycnqcycyhbhgxkamtxyxnbskyzzgjzlqjdfcjxdygjqjjpmgwgjjjpkjsbgbmmcjssclpqpdxcdyykypcjddyygywchjrtgcnyqldkljczzgzccjgdyksgpzmdlcphnjafyzdjcnmwescsglbtzcgmsdllyxqsxsbljsbbsgghfjlwpmzjnlyywdqshzxtyywhmcyhywdbxbtlmswyyfsbjcbdxxlhjhfpsxzqhfzmqcztqcxzxrdkdjhnnyzqqfnqdmmgnydxmjgdhcdycbffallztdltfkmxqzdngeqdbdczjdxbzgsqqddjcmbkxffxmkdmcsychzcmljdjynhprsjmkmpcklgdbqtfzswtfgglyplljzhgjjgypzltcsmcnbtjbhfkdhbyzgkpbbymtdlsxsbnpdkleycjnycdykzddhqgsdzsctarlltkzlgecllkjljjaqnbdggghfjtzqjsecshalqfmmgjnlyjbbtmlycxdcjpldlpcqdhsycbzsckbzmsljflhrbjsnbrgjhxpdgdjybzgdlgcsezgxlblgyxtwmabchecmwyjyzlljjshlgndjlslygkdzpzxjyyzlpcxszfgwyydlyhcljscmbjhblyjlycblydpdqysxktbytdkdxjypcnrjmfdjgklccjbctbjddbblblcdqrppxjcglzcshltoljnmdddlngkaqakgjgyhheznmshrphqqjchgmfprxcjgdychghlyrzqlcngjnzsqdkqjymszswlcfqjqxgbggxmdjwlmcrnfkkfsyyljbmqammmycctbshcptxxzzsmphfshmclmldjfyqxsdyjdjjzzhqpdszglssjbckbxyqzjsgpsxjzqznqtbdkwxjkhhgflbcsmdldgdzdblzkycqnncsybzbfglzzxswmsccmqnjqsbdqsjtxxmbldxcclzshzcxrqjgjylxzfjphymzqqydfqjjlcznzjcdgzygcdxmzysctlkphtxhtlbjxjlxscdqccbbqjfqzfsltjbtkqbsxjjljchczdbzjdczjccprnlqcgpfczlclcxzdmxmphgsgzgszzqjxlwtjpfsyaslcjbtckwcwmytcsjjljcqlwzmalbxyfbpnlschtgjwejjxxglljstgshjqlzfkcgnndszfdeqfhbsaqdgylbxmmygszldydjmjjrgbjgkgdhgkblgkbdmbylxwcxyttybkmrjjzxqjbhlmhmjjzmqasldcyxyqdlqcafywyxqhz"
 
             ' Codes 5601 to 8794 are rows 56 to 87 with 94 columns per row, looked up in the table
             ' by position. The index is (row - 56) * 94 + column and starts at 1, as Mid requires.
             ' For example, 5601 gives 1, 5701 gives 95 and 8794 gives 31 * 94 + 94 = 3008. The
             ' table must stay at least that long and keep its order.
-            GetX = UCase(Mid(Ascii_Table, CInt((CDbl(Left(CStr(GBCode), 2)) - 56) * 94 + CDbl(Right(CStr(GBCode), 2))), 1))
+            GetGBCodeIndex = UCase(Mid(PinYin_Table, CInt((CDbl(Left(CStr(GBCode), 2)) - 56) * 94 + CDbl(Right(CStr(GBCode), 2))), 1))
 
         End If
 
