@@ -381,7 +381,7 @@ Public Class clsSystem
         ' Encoding.Default is the machine's ANSI code page, so the same file can read differently
         ' on machines with other regional settings.
         Dim sReader As New System.IO.StreamReader(sStream, System.Text.Encoding.Default)
-        Dim EveryRow As Object
+        Dim EveryRow As String
         Try
             EveryRow = sReader.ReadLine
             While Not EveryRow Is Nothing
@@ -421,7 +421,7 @@ Public Class clsSystem
         ' Reads the file as UTF-16 little-endian, unlike ReadTxtFile, which uses the ANSI code
         ' page.
         Dim sReader As New System.IO.StreamReader(sStream, System.Text.Encoding.Unicode)
-        Dim EveryRow As Object
+        Dim EveryRow As String
         Try
             EveryRow = sReader.ReadLine
             While Not EveryRow Is Nothing
@@ -782,7 +782,7 @@ Public Class clsSystem
             ' by position. The index is (row - 56) * 94 + column and starts at 1, as Mid requires.
             ' For example, 5601 gives 1, 5701 gives 95 and 8794 gives 31 * 94 + 94 = 3008. The
             ' table must stay at least that long and keep its order.
-            GetGBCodeIndex = UCase(Mid(PinYin_Table, CInt((CDbl(Left(CStr(GBCode), 2)) - 56) * 94 + CDbl(Right(CStr(GBCode), 2))), 1))
+            GetGBCodeIndex = UCase(Mid(PinYin_Table, (GBCode \ 100 - 56) * 94 + GBCode Mod 100, 1))
 
         End If
 
