@@ -12,23 +12,23 @@ Public Class clsSystem
     End Function
 
     ''' <summary>
-    ''' 写注册表
+    ''' Values start at 1. A value that matches no case, such as 0, leaves mReg as Nothing, and
+    ''' the first call on it inside the Try turns that into a False or empty return.
     ''' </summary>
-    ''' <param name="MainKey">RegMainKey类型的参数</param>
-    ''' <param name="SubKey">子项比如"SOFTWARE\microsoft\windows"</param>
-    ''' <param name="KeyName">键名，比如"温度"</param>
-    ''' <returns>返回True代表写入成功，False代表写入失败，ErrMsg属性中保存了错误信息</returns>
     Public Enum RegMainKey
-        ''' <summary>
-        ''' Values start at 1. A value that matches no case, such as 0, leaves mReg as Nothing, and
-        ''' the first call on it inside the Try turns that into a False or empty return.
-        ''' </summary>
         ClassesRoot = 1
         CurrentUser = 2
         LocalMachine = 3
         Users = 4
         CurrentConfig = 5
     End Enum
+    ''' <summary>
+    ''' 写注册表
+    ''' </summary>
+    ''' <param name="MainKey">RegMainKey类型的参数</param>
+    ''' <param name="SubKey">子项比如"SOFTWARE\microsoft\windows"</param>
+    ''' <param name="KeyName">键名，比如"温度"</param>
+    ''' <returns>返回True代表写入成功，False代表写入失败，ErrMsg属性中保存了错误信息</returns>
     Public Function WriteReg(ByVal MainKey As RegMainKey, ByVal SubKey As String, ByVal KeyName As String, ByVal KeyValue As String) As Boolean
         ErrMsg = ""
 
